@@ -35,11 +35,16 @@ Public Class DatabaseTests
         Return Data(form).Tables("titles").Select("title_id='" & titleId & "'")(0)
     End Function
 
+    Function OpenDB() As Form1
+        Dim form = Open()
+        Click(form, "btnReadDB")
+        Return form
+    End Function
+
     <Fact>
     Sub ReadDBFillsPublishersAndTitles()
         Using server As New StandIn
-            Dim form = Open()
-            Click(form, "btnReadDB")
+            Dim form = OpenDB()
             Dim publishers = CType(CType(form.Controls("DataGrid1"), DataGrid).DataSource, DataTable)
             Assert.Equal(4, publishers.Rows.Count)
             Assert.Equal({3, 2, 2, 0}, publishers.Select("", "pub_id").Select(Function(p) p.GetChildRows("出版物リスト").Length))
@@ -53,8 +58,7 @@ Public Class DatabaseTests
     <Fact>
     Sub SaveDBWritesEveryLoggedChange()
         Using server As New StandIn
-            Dim form = Open()
-            Click(form, "btnReadDB")
+            Dim form = OpenDB()
             Edit(Find(form, "HL1001"), "Tides Again", 22.5D)
             Edit(Find(form, "HL1002"), "O'Neil's Light", 12.5D)
             Edit(Find(form, "HL1001"), "Tides Third", 23D)
@@ -70,8 +74,7 @@ Public Class DatabaseTests
     <Fact>
     Sub SaveDBReportsRowsChangedByAnotherUser()
         Using server As New StandIn
-            Dim form = Open()
-            Click(form, "btnReadDB")
+            Dim form = OpenDB()
             server.Query("UPDATE titles SET title='Taken' WHERE title_id='KB2001'")
             Edit(Find(form, "KB2001"), "Mine", 24.95D)
             Edit(Find(form, "KB2002"), "Birds at Dusk", 11D)
@@ -85,8 +88,7 @@ Public Class DatabaseTests
     <Fact>
     Sub EditsSavedToFileReachTheDatabase()
         Using server As New StandIn
-            Dim form = Open()
-            Click(form, "btnReadDB")
+            Dim form = OpenDB()
             Edit(Find(form, "NM3002"), "Rivers Redrawn", 3.49D)
             Click(form, "btnWriteFile")
             form.Close()

@@ -55,6 +55,14 @@ Public Class FormTests
         "<update_log><title_id>HL1</title_id><title>Tides</title><org_title>Tide</org_title><price>19.99</price><org_price>9.5</org_price></update_log>" &
         "</DataSet1>"
 
+    ' Opens the form on a pub.xml with one publisher, one title and one logged edit.
+    Function OpenFile() As Form1
+        File.WriteAllText("pub.xml", Xml)
+        Dim form = Open()
+        Click(form, "btnReadFile")
+        Return form
+    End Function
+
     <Fact>
     Sub StartBindsPublishersAndAddsTheLog()
         Dim form = Open()
@@ -69,9 +77,7 @@ Public Class FormTests
 
     <Fact>
     Sub ReadFileLoadsTablesAndLog()
-        File.WriteAllText("pub.xml", Xml)
-        Dim form = Open()
-        Click(form, "btnReadFile")
+        Dim form = OpenFile()
         Dim ds = Data(form)
         Assert.Equal("Harbor", ds.Tables("publishers").Rows(0)("pub_name"))
         Assert.Equal(19.99D, ds.Tables("titles").Rows(0)("price"))
@@ -84,9 +90,7 @@ Public Class FormTests
 
     <Fact>
     Sub EditLogsNewAndOldValues()
-        File.WriteAllText("pub.xml", Xml)
-        Dim form = Open()
-        Click(form, "btnReadFile")
+        Dim form = OpenFile()
         Dim ds = Data(form)
         ds.Tables("update_log").Clear()
         Edit(ds.Tables("titles").Rows(0), "Tides II", 21.5D)
@@ -99,9 +103,7 @@ Public Class FormTests
 
     <Fact>
     Sub WriteFileKeepsTheLog()
-        File.WriteAllText("pub.xml", Xml)
-        Dim form = Open()
-        Click(form, "btnReadFile")
+        Dim form = OpenFile()
         Edit(Data(form).Tables("titles").Rows(0), "Tides II", 21.5D)
         Assert.Equal("XMLファイルに作業状態を保存しました", Click(form, "btnWriteFile"))
         form.Close()
