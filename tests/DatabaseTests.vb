@@ -45,7 +45,7 @@ Public Class DatabaseTests
     Sub ReadDBFillsPublishersAndTitles()
         Using server As New StandIn
             Dim form = OpenDB()
-            Dim publishers = CType(CType(form.Controls("DataGrid1"), DataGrid).DataSource, DataTable)
+            Dim publishers = Listed(form)
             Assert.Equal(4, publishers.Rows.Count)
             Assert.Equal({3, 2, 2, 0}, publishers.Select("", "pub_id").Select(Function(p) p.GetChildRows("出版物リスト").Length))
             Assert.Equal(19.99D, CDec(Find(form, "HL1001")("price")))

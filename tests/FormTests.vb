@@ -9,8 +9,13 @@ Public Module Ui
         Return form
     End Function
 
+    ' The table that the grid lists.
+    Function Listed(form As Form1) As DataTable
+        Return CType(form.Controls("DataGrid1"), DataGrid).DataSource
+    End Function
+
     Function Data(form As Form1) As DataSet
-        Return CType(CType(form.Controls("DataGrid1"), DataGrid).DataSource, DataTable).DataSet
+        Return Listed(form).DataSet
     End Function
 
     ' Clicks the button and returns the text of the MsgBox it shows, after closing it.
@@ -67,7 +72,7 @@ Public Class FormTests
     Sub StartBindsPublishersAndAddsTheLog()
         Dim form = Open()
         Dim ds = Data(form)
-        Assert.Same(ds.Tables("publishers"), CType(form.Controls("DataGrid1"), DataGrid).DataSource)
+        Assert.Same(ds.Tables("publishers"), Listed(form))
         Dim relation = ds.Relations("出版物リスト")
         Assert.Same(ds.Tables("publishers").Columns("pub_id"), relation.ParentColumns(0))
         Assert.Same(ds.Tables("titles").Columns("pub_id"), relation.ChildColumns(0))
