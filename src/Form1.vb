@@ -40,23 +40,23 @@ Public Class Form1
 
     Private Sub btnReadDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReadDB.Click
 
+        SqlDataAdapter1.Fill(DataSet11)
+        SqlDataAdapter2.Fill(DataSet11)
+
         btnWriteFile.Enabled = True
         btnReadFile.Enabled = False
         btnReadDB.Enabled = False
-
-        SqlDataAdapter1.Fill(DataSet11)
-        SqlDataAdapter2.Fill(DataSet11)
 
     End Sub
 
     Private Sub btnReadFile_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnReadFile.Click
 
+        ' The update_log table is read back as well, so logged changes survive between sessions.
+        DataSet11.ReadXml("pub.xml")
+
         btnWriteFile.Enabled = True
         btnReadDB.Enabled = False
         btnReadFile.Enabled = False
-
-        ' The update_log table is read back as well, so logged changes survive between sessions.
-        DataSet11.ReadXml("pub.xml")
 
     End Sub
 
@@ -104,9 +104,9 @@ Public Class Form1
             StrSQL = "UPDATE titles SET title=@title, price=@price FROM titles "
 
             ' The update only matches if title and price still equal the values read before the
-            ' edit. A row changed by another user meanwhile matches nothing, and ExecuteNonQuery
-            ' returns 0.
-            StrSQL += "WHERE title_id=@title_id and title=@org_title and price=@org_price"
+            ' edit, a null price matching a null. A row changed by another user meanwhile matches
+            ' nothing, and ExecuteNonQuery returns 0.
+            StrSQL += "WHERE title_id=@title_id and title=@org_title and (price=@org_price or (price is null and @org_price is null))"
 
             Debug.Write(StrSQL)
 
@@ -119,8 +119,11 @@ Public Class Form1
             uCom.Parameters.AddWithValue("@org_price", DataSet11.Tables("update_log").Rows(i)("org_price"))
 
             uCom.Connection.Open()
-            cCount = uCom.ExecuteNonQuery
-            uCom.Connection.Close()
+            Try
+                cCount = uCom.ExecuteNonQuery
+            Finally
+                uCom.Connection.Close()
+            End Try
 
             ' 更新できなかった件数
             If cCount = 0 Then

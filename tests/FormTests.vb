@@ -33,8 +33,11 @@ Public Module Ui
                 Next
             End Sub
         timer.Start()
-        CType(form.Controls(name), Button).PerformClick()
-        timer.Dispose()
+        Try
+            CType(form.Controls(name), Button).PerformClick()
+        Finally
+            timer.Dispose()
+        End Try
         Return text
     End Function
 
@@ -82,7 +85,12 @@ Public Class FormTests
 
     <Fact>
     Sub ReadFileLoadsTablesAndLog()
-        Dim form = OpenFile()
+        File.Delete("pub.xml")
+        Dim form = Open()
+        Assert.Throws(Of FileNotFoundException)(Sub() Click(form, "btnReadFile"))
+        Assert.True(Enabled(form, "btnReadDB") And Enabled(form, "btnReadFile"))
+        form.Close()
+        form = OpenFile()
         Dim ds = Data(form)
         Assert.Equal("Harbor", ds.Tables("publishers").Rows(0)("pub_name"))
         Assert.Equal(19.99D, ds.Tables("titles").Rows(0)("price"))

@@ -10,4 +10,5 @@ INSERT INTO titles (title_id, title, pub_id, price) VALUES
   ('KB2001', 'The Kestrel Field Guide', '0202', 24.95),
   ('KB2002', 'Birds at Dawn', '0202', 11),
   ('NM3001', 'Roads of the Old Kingdom', '0303', 35),
-  ('NM3002', 'Rivers Drawn by Hand', '0303', 2.99);
+  ('NM3002', 'Rivers Drawn by Hand', '0303', 2.99),
+  ('NM3003', 'Coastal Charts', '0303', NULL);
