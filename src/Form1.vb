@@ -92,7 +92,7 @@ Public Class Form1
 
     Private Sub btnSaveDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveDB.Click
         Dim i As Integer, MyMsg As String
-        Dim UpdateCount As Integer, SaveCount As Integer  ' 書き込み関連変数
+        Dim SaveCount As Integer  ' 書き込み関連変数
         Dim StrSQL As String, uCom As SqlCommand, cCount As Integer
 
         SaveCount = 0  ' 書き込み件数の初期化
