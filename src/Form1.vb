@@ -92,10 +92,10 @@ Public Class Form1
 
     Private Sub btnSaveDB_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveDB.Click
         Dim i As Integer, MyMsg As String
-        Dim SaveCount As Integer  ' 書き込み関連変数
+        Dim FailCount As Integer  ' 書き込み関連変数
         Dim StrSQL As String, uCom As SqlCommand, cCount As Integer
 
-        SaveCount = 0  ' 書き込み件数の初期化
+        FailCount = 0  ' 更新できなかった件数の初期化
 
         ' アップデートログに登録されている数だけLoopする
         For i = 0 To DataSet11.Tables("update_log").Rows.Count - 1
@@ -127,8 +127,7 @@ Public Class Form1
 
             ' 更新できなかった件数
             If cCount = 0 Then
-                ' This counts updates that matched no row, not rows saved.
-                SaveCount += 1
+                FailCount += 1
             End If
 
         Next
@@ -137,8 +136,8 @@ Public Class Form1
         DataSet11.Tables("update_log").Clear()
         MyMsg = "すべての変更をデータベースに反映しました。"
 
-        If SaveCount > 0 Then
-            MyMsg = SaveCount & " 件更新できませんでした。他のユーザーが変更した可能性があります。"
+        If FailCount > 0 Then
+            MyMsg = FailCount & " 件更新できませんでした。他のユーザーが変更した可能性があります。"
         End If
 
         MsgBox(MyMsg)
